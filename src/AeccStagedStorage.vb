@@ -5,7 +5,7 @@ Imports Autodesk.AECC.Interop.UiLand
 Public Class AeccStagedStorage
     Inherits Form
 
-    Private cboSurface As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Bounds = New Rectangle(90, 12, 250, 20)}
+    Private cboSurface As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(90, 12), .Width = 250}
     Private chkObjectsOnly As New CheckBox With {.Text = "Extract as drawing objects only", .Bounds = New Rectangle(12, 40, 250, 20)}
     Private chkRemain As New CheckBox With {.Text = "Keep the extracted polylines", .Bounds = New Rectangle(12, 64, 250, 20)}
     Private chkLayer As New CheckBox With {.Text = "Move them to layer:", .Bounds = New Rectangle(12, 88, 160, 20)}

@@ -6,7 +6,7 @@ Imports Autodesk.AECC.Interop.UiLand
 Public Class AlignToHECRAS
     Inherits Form
 
-    Private cboAlignment As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Bounds = New Rectangle(90, 12, 250, 20)}
+    Private cboAlignment As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(90, 12), .Width = 250}
     Private txtRiver As New TextBox With {.Bounds = New Rectangle(90, 42, 250, 20)}
     Private txtReach As New TextBox With {.Bounds = New Rectangle(90, 72, 250, 20)}
     Private txtFile As New TextBox With {.Bounds = New Rectangle(90, 102, 250, 20)}
