@@ -15,7 +15,7 @@ Public Class AeccHECRASImport
     Public Sub New()
         Text = "Import from HEC-RAS"
         ClientSize = New Size(433, 115)
-        Controls.AddRange({New Label With {.Text = "File:", .Location = New Point(12, 15)}, New Label With {.Text = "Layer:", .Location = New Point(12, 45)},
+        Controls.AddRange({New Label With {.Text = "File:", .Location = New Point(12, 15), .AutoSize = True}, New Label With {.Text = "Layer:", .Location = New Point(12, 45), .AutoSize = True},
                            txtFile, txtLayer, btnBrowse, btnOK, btnHelp, New Button With {.Text = "Cancel", .Location = New Point(346, 80), .DialogResult = DialogResult.Cancel}})
         AddHandler btnHelp.Click, Sub() AeccC3DCOM.OpenHelp("AeccHF_ImportHECRAS")
     End Sub

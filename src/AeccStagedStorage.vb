@@ -20,7 +20,7 @@ Public Class AeccStagedStorage
         For Each Column As String In {"Elevation", "Area", "Incremental Volume", "Cumulative Volume"}
             lvTable.Columns.Add(Column, 118)
         Next
-        Controls.AddRange({New Label With {.Text = "Surface:", .Location = New Point(12, 15)}, cboSurface, chkObjectsOnly, chkRemain, chkLayer, txtLayer, lvTable, btnCalculate, btnHelp,
+        Controls.AddRange({New Label With {.Text = "Surface:", .Location = New Point(12, 15), .AutoSize = True}, cboSurface, chkObjectsOnly, chkRemain, chkLayer, txtLayer, lvTable, btnCalculate, btnHelp,
                            New Button With {.Text = "Close", .Location = New Point(417, 332), .DialogResult = DialogResult.Cancel}})
         AddHandler btnHelp.Click, Sub() AeccC3DCOM.OpenHelp("AeccHF_StageStorage")
         For Each Surf As AeccSurface In New AeccApplication().ActiveDocument.Surfaces

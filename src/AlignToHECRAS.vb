@@ -22,7 +22,7 @@ Public Class AlignToHECRAS
         AddHandler btnHelp.Click, Sub() AeccC3DCOM.OpenHelp("AeccHF_ExportHECRAS")
         Dim Top As Integer = 15
         For Each Caption As String In {"Alignment:", "River:", "Reach:", "File:"}
-            Controls.Add(New Label With {.Text = Caption, .Location = New Point(12, Top)})
+            Controls.Add(New Label With {.Text = Caption, .Location = New Point(12, Top), .AutoSize = True})
             Top += 30
         Next
         For Each Align As AeccAlignment In New AeccApplication().ActiveDocument.Alignments
