@@ -101,7 +101,7 @@ Public Class AeccC3DCOM
                                         For Each pline As AcadLWPolyline In Contours1
                                             pline.Delete()
                                         Next
-                                        For Each pline As AcadLWPolyline In Contours2
+                                        For Each pline As AcadLWPolyline In If(Contours2, {})
                                             pline.Delete()
                                         Next
                                     End If

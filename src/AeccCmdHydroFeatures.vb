@@ -25,8 +25,12 @@ Public Class AeccCmdHydroFeatures
             ' Floating windows are turned off while the modal dialog is open and turned back
             ' on after it closes. The other commands use the same pairing.
             AeccShowCommonDialogs.EnableFloatingWindow(False)
-            Dialog.ShowDialog()
-            AeccShowCommonDialogs.EnableFloatingWindow(True)
+            Try
+                Dialog.ShowDialog()
+            Finally
+                AeccShowCommonDialogs.EnableFloatingWindow(True)
+                Dialog.Dispose()
+            End Try
         End If
     End Sub
 
@@ -39,8 +43,12 @@ Public Class AeccCmdHydroFeatures
         Dim Dialog As New AeccHydroFeatures.AlignToHECRAS
         If (Not Dialog Is Nothing) Then
             AeccShowCommonDialogs.EnableFloatingWindow(False)
-            Dialog.ShowDialog()
-            AeccShowCommonDialogs.EnableFloatingWindow(True)
+            Try
+                Dialog.ShowDialog()
+            Finally
+                AeccShowCommonDialogs.EnableFloatingWindow(True)
+                Dialog.Dispose()
+            End Try
         End If
     End Sub
 
@@ -49,8 +57,12 @@ Public Class AeccCmdHydroFeatures
         Dim Dialog As New AeccHydroFeatures.AeccHECRASImport
         If (Not Dialog Is Nothing) Then
             AeccShowCommonDialogs.EnableFloatingWindow(False)
-            Dialog.ShowDialog()
-            AeccShowCommonDialogs.EnableFloatingWindow(True)
+            Try
+                Dialog.ShowDialog()
+            Finally
+                AeccShowCommonDialogs.EnableFloatingWindow(True)
+                Dialog.Dispose()
+            End Try
         End If
     End Sub
 

@@ -5,7 +5,6 @@ Namespace Global.AeccHydroFeaturesLib
 
     Public Class CoreStuff
 
-        ''' <summary>A polyline's area, elevation and X,Y vertices.</summary>
         Public Class PlineData
             Public Property Area As Double
             Public Property Elevation As Double

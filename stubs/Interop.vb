@@ -61,12 +61,12 @@ Namespace Autodesk.AECC.Interop.Land
             Return New AeccSurfaceStatistics With {.MinElevation = Elevations.Min(), .MaxElevation = Elevations.Max()}
         End Function
 
-        ''' <summary>Copies of the major (4) or minor (5) contours in range, put in model space.</summary>
+        ''' <summary>Copies of the majors (4) or minors (5) in range, added to model space; Nothing if none.</summary>
         Public Function ExtractContour(orientation As Integer, type As Integer, min As Double, max As Double) As Object()
             Dim Copies As AcadLWPolyline() = If(type = 4, Majors, Minors).Where(Function(p) p.Elevation >= min AndAlso p.Elevation <= max).
                 Select(Function(p) New AcadLWPolyline With {.Coordinates = p.Coordinates, .Elevation = p.Elevation, .Layer = p.Layer}).ToArray()
             AeccApplication.Drawing.ModelSpace.AddRange(Copies)
-            Return Copies
+            Return If(Copies.Any(), Copies, Nothing)
         End Function
     End Class
 
@@ -78,7 +78,6 @@ Namespace Autodesk.AECC.Interop.Land
         <XmlElement("Polyline")> Public ContourEntities As List(Of AcadLWPolyline)
     End Class
 
-    ''' <summary>Each link of the settings chain, down to Precision.Value.</summary>
     Public Class AeccSettings
         Public SurfaceSettings, AmbientSettings, AreaSettings, ElevationSettings, VolumeSettings, Precision As AeccSettings
         <XmlAttribute> Public Value As Integer
@@ -101,7 +100,6 @@ End Namespace
 Namespace Autodesk.AutoCAD.Interop.Common
 
     Public Class AcadLWPolyline
-        ''' <summary>Vertices as flat X,Y.</summary>
         <XmlAttribute> Public Coordinates As Double()
         <XmlAttribute> Public Elevation As Double
         <XmlAttribute> Public Layer As String = "0"

@@ -7,7 +7,6 @@ Imports Autodesk.AutoCAD.Interop.Common
 Imports Autodesk.AutoCAD.Runtime
 Imports Xunit
 
-' Each test opens the sample drawing afresh.
 Public Class PlugInTests
     Private ReadOnly Drawing As AeccDocument = AeccDocument.Open("Pond.xml")
     Private ReadOnly TempFile As String = Path.GetTempPath() & Guid.NewGuid().ToString()
@@ -46,6 +45,8 @@ Public Class PlugInTests
         Assert.Equal({100.0, 104, 100, 102, 104, 101, 101, 103}, Plines.Select(Function(p) p.Elevation))
         Assert.Equal(6, Drawing.ModelSpace.FindAll(Function(p) p.Layer = "POND").Count)
         Assert.Equal("POND", Drawing.Layers(2).Name)
+        Drawing.Surfaces(0).Minors.Clear()
+        Assert.True(New AeccC3DCOM().GetSurfaceContours("Pond", True, False, False, "", Plines))
     End Sub
 
     <Fact>
