@@ -114,8 +114,6 @@ Public Class AeccC3DCOM
                 End If
 
             Catch exc As Exception
-                Dim errmsg As String = "GetSurfaceContours(...) failed - "
-                errmsg += exc.Message
                 bRU = False
             End Try
         End If
@@ -146,8 +144,6 @@ Public Class AeccC3DCOM
             End If
 
         Catch exc As Exception
-            Dim errmsg As String = "GetSurfacePrecisions(...) failed - "
-            errmsg += exc.Message
             bRU = False
         End Try
 
@@ -197,8 +193,6 @@ Public Class AeccC3DCOM
 
                 bRU = True
             Catch exc As Exception
-                Dim errmsg As String = "ConvertCOMPolylineToPlineData(...) failed - "
-                errmsg += exc.Message
                 bRU = False
             End Try
         End If
