@@ -16,7 +16,7 @@ Public Class AeccC3DCOM
     ''' is Nothing, when nothing was converted, or when any step throws.
     ''' </summary>
     Public Function GetSurfaceContours(SurfaceName As String, bExtractAsAutoCADObjectsOnly As Boolean, bRemainPolyline As Boolean, bChangeLayerName As Boolean, LayerName As String, ByRef Plines As List(Of AeccHydroFeaturesLib.CoreStuff.PlineData)) As Boolean
-        Dim bRU As Boolean = False
+        Dim bSuccess As Boolean = False
 
         If (Not Plines Is Nothing) Then
             Try
@@ -50,8 +50,8 @@ Public Class AeccC3DCOM
                                 For Each Contour As AeccSurfaceContour In Surf.contours
                                     For Each e As Object In Contour.ContourEntities
                                         Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
-                                        bRU = ConvertCOMPolylineToPlineData(e, PLD)
-                                        If bRU Then
+                                        bSuccess = ConvertCOMPolylineToPlineData(e, PLD)
+                                        If bSuccess Then
                                             Plines.Add(PLD)
                                         End If
                                     Next
@@ -71,8 +71,8 @@ Public Class AeccC3DCOM
                                 If Not Contours1 Is Nothing Then
                                     For Each Pline As AcadLWPolyline In Contours1
                                         Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
-                                        bRU = ConvertCOMPolylineToPlineData(Pline, PLD)
-                                        If bRU Then
+                                        bSuccess = ConvertCOMPolylineToPlineData(Pline, PLD)
+                                        If bSuccess Then
                                             Plines.Add(PLD)
                                         End If
                                         ' Only the drawing object's layer changes; the data
@@ -86,8 +86,8 @@ Public Class AeccC3DCOM
                                     If Not Contours2 Is Nothing Then
                                         For Each Pline As AcadLWPolyline In Contours2
                                             Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
-                                            bRU = ConvertCOMPolylineToPlineData(Pline, PLD)
-                                            If bRU Then
+                                            bSuccess = ConvertCOMPolylineToPlineData(Pline, PLD)
+                                            If bSuccess Then
                                                 Plines.Add(PLD)
                                             End If
                                             If bChangeLayerName = True Then
@@ -114,11 +114,11 @@ Public Class AeccC3DCOM
                 End If
 
             Catch exc As Exception
-                bRU = False
+                bSuccess = False
             End Try
         End If
 
-        Return bRU
+        Return bSuccess
     End Function
 
     ''' <summary>
@@ -126,7 +126,7 @@ Public Class AeccC3DCOM
     ''' earlier outputs set.
     ''' </summary>
     Public Function GetSurfacePrecisions(ByRef AreaPrecision As Integer, ByRef ElevationPrecision As Integer, ByRef VolumePrecision As Integer) As Boolean
-        Dim bRU As Boolean = False
+        Dim bSuccess As Boolean = False
 
         Try
 
@@ -139,15 +139,15 @@ Public Class AeccC3DCOM
                     AreaPrecision = AeccDoc.Settings.SurfaceSettings.AmbientSettings.AreaSettings.Precision.Value
                     ElevationPrecision = AeccDoc.Settings.SurfaceSettings.AmbientSettings.ElevationSettings.Precision.Value
                     VolumePrecision = AeccDoc.Settings.SurfaceSettings.AmbientSettings.VolumeSettings.Precision.Value
-                    bRU = True
+                    bSuccess = True
                 End If
             End If
 
         Catch exc As Exception
-            bRU = False
+            bSuccess = False
         End Try
 
-        Return bRU
+        Return bSuccess
     End Function
 
     ''' <summary>
@@ -155,7 +155,7 @@ Public Class AeccC3DCOM
     ''' PlineDataObj untouched.
     ''' </summary>
     Public Function ConvertCOMPolylineToPlineData(Pline As AcadLWPolyline, ByRef PlineDataObj As AeccHydroFeaturesLib.CoreStuff.PlineData) As Boolean
-        Dim bRU As Boolean = False
+        Dim bSuccess As Boolean = False
 
         If (Not Pline Is Nothing) Then
             Try
@@ -191,13 +191,13 @@ Public Class AeccC3DCOM
                     End If
                 Next
 
-                bRU = True
+                bSuccess = True
             Catch exc As Exception
-                bRU = False
+                bSuccess = False
             End Try
         End If
 
-        Return bRU
+        Return bSuccess
     End Function
 
 #End Region
