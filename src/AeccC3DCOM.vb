@@ -47,7 +47,7 @@ Public Class AeccC3DCOM
                             ' skipped and extraction always runs.
                             If (bExtractAsAutoCADObjectsOnly = False) Then
                                 ' Loop through each of the surface contours and collect their Plines.
-                                For Each Contour As AeccSurfaceContour In Surf.contours
+                                For Each Contour As AeccSurfaceContour In Surf.Contours
                                     For Each e As Object In Contour.ContourEntities
                                         Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
                                         bSuccess = ConvertCOMPolylineToPlineData(e, PLD)
@@ -67,9 +67,9 @@ Public Class AeccC3DCOM
                             If bResults Then
 
                                 ' Extract the Surface Polylines of the Major Interval contours from the Civil 3D Surfaces object.
-                                Dim Contours1() As Object = Surf.ExtractContour(1, 4, Surf.Statistics.MinElevation, Surf.Statistics.MaxElevation)
-                                If Not Contours1 Is Nothing Then
-                                    For Each Pline As AcadLWPolyline In Contours1
+                                Dim MajorContours() As Object = Surf.ExtractContour(1, 4, Surf.Statistics.MinElevation, Surf.Statistics.MaxElevation)
+                                If Not MajorContours Is Nothing Then
+                                    For Each Pline As AcadLWPolyline In MajorContours
                                         Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
                                         bSuccess = ConvertCOMPolylineToPlineData(Pline, PLD)
                                         If bSuccess Then
@@ -82,9 +82,9 @@ Public Class AeccC3DCOM
                                         End If
                                     Next
                                     ' Extract the Surface Polylines of the Minor Interval contours from the Civil 3D Surfaces object.
-                                    Dim Contours2() As Object = Surf.ExtractContour(1, 5, Surf.Statistics.MinElevation, Surf.Statistics.MaxElevation)
-                                    If Not Contours2 Is Nothing Then
-                                        For Each Pline As AcadLWPolyline In Contours2
+                                    Dim MinorContours() As Object = Surf.ExtractContour(1, 5, Surf.Statistics.MinElevation, Surf.Statistics.MaxElevation)
+                                    If Not MinorContours Is Nothing Then
+                                        For Each Pline As AcadLWPolyline In MinorContours
                                             Dim PLD As New AeccHydroFeaturesLib.CoreStuff.PlineData
                                             bSuccess = ConvertCOMPolylineToPlineData(Pline, PLD)
                                             If bSuccess Then
@@ -98,10 +98,10 @@ Public Class AeccC3DCOM
 
                                     ' Delete the extracted copies of the Major and Minor contours from the AutoCAD Database.
                                     If bRemainPolyline = False Then
-                                        For Each pline As AcadLWPolyline In Contours1
+                                        For Each pline As AcadLWPolyline In MajorContours
                                             pline.Delete()
                                         Next
-                                        For Each pline As AcadLWPolyline In If(Contours2, {})
+                                        For Each pline As AcadLWPolyline In If(MinorContours, {})
                                             pline.Delete()
                                         Next
                                     End If
